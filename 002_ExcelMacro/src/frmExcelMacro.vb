@@ -1,0 +1,60 @@
+Public Class frmExcelMacro
+    Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
+        ' Application.Exit still raises FormClosing, so position is saved.
+        Application.Exit()
+    End Sub
+
+    Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
+        Dim OpenDlg As New OpenFileDialog
+
+        ' GetDirectoryName rejects an empty string, hence the guard.
+        If txtFileName.Text <> "" Then
+            OpenDlg.InitialDirectory = IO.Path.GetDirectoryName(txtFileName.Text)
+        End If
+        OpenDlg.Filter = "Excel Macro Files|*.xma|All Files|*.*"
+
+        If OpenDlg.ShowDialog = Windows.Forms.DialogResult.OK Then
+            txtFileName.Text = OpenDlg.FileName
+            ' Only a confirmed choice is stored; cancelling keeps the previous value.
+            Call SetReg("HKEY_CURRENT_USER\Software\AlraTro\ExcelMacro\System", "ControlFile", txtFileName.Text)
+        End If
+    End Sub
+
+    Private Sub frmExcelMacro_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        Call SaveFormSettings()
+    End Sub
+
+    Private Sub frmExcelMacro_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        txtFileName.Text = GetReg("HKEY_CURRENT_USER\Software\AlraTro\ExcelMacro\System", "ControlFile")
+        Call LoadFormSettings()
+    End Sub
+
+    Private Sub btnProcessNow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnProcessNow.Click
+        Call ProcessMacro(txtFileName.Text, False)
+    End Sub
+
+    Private Sub LoadFormSettings()
+        Dim s As String
+        Dim lLeft As Integer
+
+        ' An empty value means no position was saved, so the designer location stays; a
+        ' non-numeric value makes CInt throw.
+        s = GetReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Top")
+        If s <> "" Then
+            Me.Top = CInt(s)
+        End If
+
+        s = GetReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Left")
+        If s <> "" Then
+            lLeft = CInt(s)
+            Me.Left = lLeft
+        End If
+
+    End Sub
+
+    Private Sub SaveFormSettings()
+        ' Must use the same key as LoadFormSettings, or the saved position is never read back.
+        SetReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Top", Me.Top.ToString)
+        SetReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Left", Me.Left.ToString)
+    End Sub
+End Class
