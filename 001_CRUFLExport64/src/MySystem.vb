@@ -4,6 +4,7 @@ Imports Microsoft.Win32
 Public Class MySystem
     Implements AlraTroInterfaces.iSystem
     Public Function UserName() As String Implements AlraTroInterfaces.iSystem.UserName
+        My.User.InitializeWithWindowsUser()
         Return My.User.Name
     End Function
     Public Function MachineName() As String Implements AlraTroInterfaces.iSystem.MachineName

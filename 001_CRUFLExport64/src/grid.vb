@@ -43,7 +43,6 @@ Public Class Grid
         Dim r As Integer
         Dim c As Integer
         Dim LineOut As String
-        Dim sOut(GridRows) As String
         Dim LicenseStatus As String
         LicenseStatus = LicenseType(LicenseCode)
 
@@ -57,6 +56,7 @@ Public Class Grid
                 If GridCols > 10 Then GridCols = 10
                 If GridRows > 10 Then GridRows = 10
             End If
+            Dim sOut(GridRows) As String
             If Filename = "" Then
                 Return "ERROR: No filename specified"
             End If

@@ -65,7 +65,7 @@ Public Class Msg
 
     Public Function SaveMessage(RemoteFile As String, MsgTo As String, MsgSubject As String) As String Implements AlraTroInterfaces.iMsg.SaveMessage
         Dim xD As New System.Xml.XmlDocument
-        If File.Exists(RemoteFile) Then Return "No remote control file specified"
+        If RemoteFile = "" Then Return "No remote control file specified"
         xD.LoadXml(XMLHeader("MailMessage"))
         xD = NewElement(xD, "MailMessage", "To", MsgTo)
         xD = NewElement(xD, "MailMessage", "Subject", MsgSubject)
