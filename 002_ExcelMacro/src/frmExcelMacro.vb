@@ -1,4 +1,6 @@
 Public Class frmExcelMacro
+    Dim oSystem As New CRUFLExport64.MySystem
+
     Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
         ' Application.Exit still raises FormClosing, so position is saved.
         Application.Exit()
@@ -16,7 +18,7 @@ Public Class frmExcelMacro
         If OpenDlg.ShowDialog = Windows.Forms.DialogResult.OK Then
             txtFileName.Text = OpenDlg.FileName
             ' Only a confirmed choice is stored; cancelling keeps the previous value.
-            Call SetReg("HKEY_CURRENT_USER\Software\AlraTro\ExcelMacro\System", "ControlFile", txtFileName.Text)
+            Call oSystem.SetUserReg("HKEY_CURRENT_USER\Software\AlraTro\ExcelMacro\System", "ControlFile", txtFileName.Text)
         End If
     End Sub
 
@@ -25,7 +27,7 @@ Public Class frmExcelMacro
     End Sub
 
     Private Sub frmExcelMacro_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-        txtFileName.Text = GetReg("HKEY_CURRENT_USER\Software\AlraTro\ExcelMacro\System", "ControlFile")
+        txtFileName.Text = oSystem.GetUserReg("HKEY_CURRENT_USER\Software\AlraTro\ExcelMacro\System", "ControlFile")
         Call LoadFormSettings()
     End Sub
 
@@ -39,12 +41,12 @@ Public Class frmExcelMacro
 
         ' An empty value means no position was saved, so the designer location stays; a
         ' non-numeric value makes CInt throw.
-        s = GetReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Top")
+        s = oSystem.GetUserReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Top")
         If s <> "" Then
             Me.Top = CInt(s)
         End If
 
-        s = GetReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Left")
+        s = oSystem.GetUserReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Left")
         If s <> "" Then
             lLeft = CInt(s)
             Me.Left = lLeft
@@ -54,7 +56,7 @@ Public Class frmExcelMacro
 
     Private Sub SaveFormSettings()
         ' Must use the same key as LoadFormSettings, or the saved position is never read back.
-        SetReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Top", Me.Top.ToString)
-        SetReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Left", Me.Left.ToString)
+        oSystem.SetUserReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Top", Me.Top.ToString)
+        oSystem.SetUserReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Left", Me.Left.ToString)
     End Sub
 End Class
