@@ -18,12 +18,14 @@ Friend Module Common
         Return NewElement(xD, "Remote", TagName, TagValue).OuterXml
     End Function
     ''' <summary>
-    ''' Appends ElementName, holding ElementValue, as the last child of the first ParentName element.
+    ''' Appends ElementName, holding ElementValue, as the last child of the last ParentName element,
+    ''' so that elements, and lists of like elements, stand in call order.
     ''' </summary>
     Public Function NewElement(xD As System.Xml.XmlDocument, ParentName As String, ElementName As String, ElementValue As String) As System.Xml.XmlDocument
         Dim xE As System.Xml.XmlElement = xD.CreateElement(ElementName)
+        Dim xParents As System.Xml.XmlNodeList = xD.GetElementsByTagName(ParentName)
         xE.InnerText = ElementValue
-        xD.GetElementsByTagName(ParentName)(0).AppendChild(xE)
+        xParents(xParents.Count - 1).AppendChild(xE)
         Return xD
     End Function
     Public Function BuildBurstingLine(ParameterName As String, ParameterValue As String, OutputType As String, Format As String, Destination As String, OptionValue As String) As String
