@@ -38,4 +38,15 @@ Friend Module Common
         If LicenseCode = "" Then Return "Trial"
         Return "Invalid"
     End Function
+    ''' <summary>
+    ''' Runs Work and returns Done, or the exception's message when it fails.
+    ''' </summary>
+    Public Function Attempt(Work As Action, Done As String) As String
+        Try
+            Work()
+            Return Done
+        Catch ex As Exception
+            Return ex.Message
+        End Try
+    End Function
 End Module

@@ -7,47 +7,22 @@ Public Class MyFile
         Return File.Exists(FName)
     End Function
     Public Function Delete(FName As String) As String Implements AlraTroInterfaces.iFile.Delete
-        Try
-            ' Unlike File.Delete, this throws for a missing file, so the caller is told.
-            My.Computer.FileSystem.DeleteFile(FName)
-            Return "Deleted " & FName
-        Catch ex As Exception
-            Return ex.Message
-        End Try
+        ' Unlike File.Delete, this throws for a missing file, so the caller is told.
+        Return Attempt(Sub() My.Computer.FileSystem.DeleteFile(FName), "Deleted " & FName)
     End Function
     Public Function Rename(FromName As String, ToName As String) As String Implements AlraTroInterfaces.iFile.Rename
-        Try
-            File.Move(FromName, ToName)
-            Return "Renamed " & FromName & " to " & ToName
-        Catch ex As Exception
-            Return ex.Message
-        End Try
+        Return Attempt(Sub() File.Move(FromName, ToName), "Renamed " & FromName & " to " & ToName)
     End Function
     Public Function Copy(FromName As String, ToName As String) As String Implements AlraTroInterfaces.iFile.Copy
-        Try
-            File.Copy(FromName, ToName)
-            Return "Copied " & FromName & " to " & ToName
-        Catch ex As Exception
-            Return ex.Message
-        End Try
+        Return Attempt(Sub() File.Copy(FromName, ToName), "Copied " & FromName & " to " & ToName)
     End Function
     Public Function FolderExists(FolderName As String) As Boolean Implements AlraTroInterfaces.iFile.FolderExists
         Return Directory.Exists(FolderName)
     End Function
     Public Function FolderCreate(NewFolder As String) As String Implements AlraTroInterfaces.iFile.FolderCreate
-        Try
-            Directory.CreateDirectory(NewFolder)
-            Return "Folder Created " & NewFolder
-        Catch ex As Exception
-            Return ex.Message
-        End Try
+        Return Attempt(Sub() Directory.CreateDirectory(NewFolder), "Folder Created " & NewFolder)
     End Function
     Public Function FolderRename(FromName As String, ToName As String) As String Implements AlraTroInterfaces.iFile.FolderRename
-        Try
-            Directory.Move(FromName, ToName)
-            Return "Folder Renamed " & FromName & " to " & ToName
-        Catch ex As Exception
-            Return ex.Message
-        End Try
+        Return Attempt(Sub() Directory.Move(FromName, ToName), "Folder Renamed " & FromName & " to " & ToName)
     End Function
 End Class
