@@ -18,14 +18,19 @@ Friend Module Common
         Return NewElement(xD, "Remote", TagName, TagValue).OuterXml
     End Function
     ''' <summary>
-    ''' Appends ElementName, holding ElementValue, as the last child of the last ParentName element,
-    ''' so that elements, and lists of like elements, stand in call order.
+    ''' Appends ElementName, holding ElementValue, as the last child of ParentName: the root, or
+    ''' else the element most recently appended to it (followed down through last children), so that
+    ''' elements, and lists of like elements, stand in call order. The search reads only that path,
+    ''' not the whole document, so a long document is built in linear time.
     ''' </summary>
     Public Function NewElement(xD As System.Xml.XmlDocument, ParentName As String, ElementName As String, ElementValue As String) As System.Xml.XmlDocument
         Dim xE As System.Xml.XmlElement = xD.CreateElement(ElementName)
-        Dim xParents As System.Xml.XmlNodeList = xD.GetElementsByTagName(ParentName)
+        Dim xParent As System.Xml.XmlNode = xD.DocumentElement
+        Do Until xParent.Name = ParentName
+            xParent = xParent.LastChild
+        Loop
         xE.InnerText = ElementValue
-        xParents(xParents.Count - 1).AppendChild(xE)
+        xParent.AppendChild(xE)
         Return xD
     End Function
     Public Function BuildBurstingLine(ParameterName As String, ParameterValue As String, OutputType As String, Format As String, Destination As String, OptionValue As String) As String
