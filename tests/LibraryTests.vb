@@ -34,6 +34,8 @@ Public Class MySystemTests
         Try
             Assert.Equal("/srv/alratro/", Sys.SharedFolder)
             Assert.Equal("/srv/alratro/Remote\", Sys.RemoteFolder)
+            Environment.SetEnvironmentVariable("AlraTro_SharedFolder", "/srv/alratro")
+            Assert.Equal("/srv/alratro\Remote\", Sys.RemoteFolder)
         Finally
             Environment.SetEnvironmentVariable("AlraTro_SharedFolder", Nothing)
         End Try

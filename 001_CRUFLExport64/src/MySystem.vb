@@ -37,13 +37,12 @@ Public Class MySystem
         If IO.Directory.Exists(SharedFolderName) Then Return SharedFolderName
         Dim sDir As String = Environment.GetEnvironmentVariable("AlraTro_SharedFolder")
         ' In VB, Nothing = "" is True, so an unset variable falls through. A value that is set is
-        ' returned as given, with no trailing backslash added.
-        If sDir <> "" Then Return sDir
+        ' returned with a trailing backslash added when it ends in no separator.
+        If sDir <> "" Then Return If(sDir.EndsWith("\") Or sDir.EndsWith("/"), sDir, sDir & "\")
         Return PublicDataFolder() & "AlraTro\Shared\"
     End Function
     Public Function RemoteFolder() As String Implements AlraTroInterfaces.iSystem.RemoteFolder
-        ' This assumes SharedFolder ends in a backslash, which the environment-variable branch
-        ' does not ensure.
+        ' SharedFolder always ends in a separator.
         Return SharedFolder() & "Remote\"
     End Function
     Public Function GetUserReg(sKey As String, sName As String) As String Implements AlraTroInterfaces.iSystem.GetUserReg
@@ -59,6 +58,7 @@ Public Class MySystem
         Catch ex As Exception
             sResult = ""
         End Try
+        If RegistryKey IsNot Nothing Then RegistryKey.Close()
         Return sResult
     End Function
     Public Sub SetUserReg(sKey As String, sName As String, sVal As String) Implements AlraTroInterfaces.iSystem.SetUserReg
@@ -68,6 +68,7 @@ Public Class MySystem
         ' SetValue.
         If RegistryKey Is Nothing Then RegistryKey = Registry.CurrentUser.CreateSubKey(sKey)
         RegistryKey.SetValue(sName, sVal)
+        RegistryKey.Close()
     End Sub
 
 End Class

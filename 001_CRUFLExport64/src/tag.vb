@@ -100,11 +100,11 @@ Public Class Tag
         Return ""
     End Function
     Public Function FetchValueByPos(Index As Integer) As String
-        If Index < 0 Or Index > TagCount Then Return ""
+        If Index < 0 Or Index >= TagCount Then Return ""
         Return Tags(Index, 1)
     End Function
     Public Function FetchTagByPos(Index As Integer) As String
-        If Index < 0 Or Index > TagCount Then Return ""
+        If Index < 0 Or Index >= TagCount Then Return ""
         Return Tags(Index, 0)
     End Function
     Public Function Exists(TagName As String) As Boolean
