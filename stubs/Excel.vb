@@ -45,7 +45,7 @@ Public Class Workbook
     Public Sub SaveAs(Filename As String)
         Book.SaveAs(Filename)
     End Sub
-    Public Sub Close()
+    Public Sub Close(Optional SaveChanges As Object = Nothing)
         Book.Dispose()
     End Sub
 End Class

@@ -61,6 +61,26 @@ Public Class ExcelMacroTests
     End Sub
 
     <Fact>
+    Public Sub KeepsAMacroWorkbookAndItsSheets()
+        Using Book As New XLWorkbook
+            For Each sName As String In {"Sheet1", "Sheet2", "Sheet3"}
+                Book.Worksheets.Add(sName)
+            Next
+            Book.SaveAs(sDir & "macro.xlsm")
+        End Using
+        ProcessMacro(ControlFile("<ExcelFile>" & sDir & "macro.xlsm</ExcelFile>",
+            "<Cell><Worksheet>1</Worksheet><Row>1</Row><Col>1</Col><Value>one</Value></Cell>", "<ExcelWorksheet>Sheet3</ExcelWorksheet>",
+            "<Cell><Worksheet>1</Worksheet><Row>2</Row><Col>1</Col><Value>two</Value></Cell>", "<ExcelWorksheet>Summary</ExcelWorksheet>"), True)
+        Using Book As New XLWorkbook(sDir & "macro.xlsm")
+            Assert.Equal({"Summary", "Sheet1", "Sheet2", "Sheet3"}, Book.Worksheets.Select(Function(w) w.Name))
+            Assert.Equal("two", Book.Worksheet("Sheet1").Cell(2, 1).GetString)
+        End Using
+        Using Doc As DocumentFormat.OpenXml.Packaging.SpreadsheetDocument = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(sDir & "macro.xlsm", False)
+            Assert.Equal(DocumentFormat.OpenXml.SpreadsheetDocumentType.MacroEnabledWorkbook, Doc.DocumentType)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RefusesABadControlFile()
         Assert.Equal("ERROR: Cannot Find File=" & sDir & "none.xma", ProcessMacro(sDir & "none.xma", True))
         File.WriteAllText(sDir & "root.xma", "<Workbook><Application>ExcelMacro</Application></Workbook>")

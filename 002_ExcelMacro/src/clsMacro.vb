@@ -42,6 +42,9 @@ Class clsMacro
         Catch ex As Exception
             Call LogEntry(sLog, "ERROR in Processsing: " & ex.Message)
             Return "ERROR in Processsing: " & ex.Message
+        Finally
+            ' An error or early return leaves Excel open; a completed run has already closed it.
+            Call CloseExcel()
         End Try
 
         Return sResult
@@ -73,6 +76,8 @@ Class clsMacro
             For Each ItemNode As XmlNode In xNode
                 ' Node names are matched case-insensitively. Unknown names are only logged, and
                 ' processing carries on.
+                ' Any node but a cell may change the current sheet, so the next cell fetches its sheet again.
+                If ItemNode.Name.ToLower <> "cell" Then CurrentSheet = 0
                 Select Case ItemNode.Name.ToLower
                     Case "application"
                         ' This text comparison is exact and case-sensitive, unlike the node-name
@@ -84,7 +89,9 @@ Class clsMacro
                             Call LogEntry(LogFile, "Application Confirmed: " & ItemNode.InnerText)
                         End If
                     Case "excelfile"
-                        ' Open the workbook, or add a new one.
+                        ' Open the workbook, or add a new one. The workbook of an earlier excelfile node
+                        ' is closed unsaved.
+                        Call CloseExcel()
                         oExcelApp = New Microsoft.Office.Interop.Excel.Application
                         Dim sFile As String = ItemNode.InnerText
                         SourceFile = sFile
@@ -130,8 +137,8 @@ Class clsMacro
                             End If
                         Next
                         If wsFound = False Then
-                            oExcelWB.Sheets.Add()
-                            oExcelWS = oExcelWB.Worksheets(oExcelWB.Worksheets.Count - 1)
+                            ' Add puts the new sheet before the active one and returns it.
+                            oExcelWS = oExcelWB.Sheets.Add()
                             oExcelWS.Name = sSheet
                             Call LogEntry(LogFile, "Worksheet Created=" & sSheet)
                         End If
@@ -150,10 +157,10 @@ Class clsMacro
                 Dim sExt As String = IO.Path.GetExtension(SourceFile).ToLower
                 ' The old work file is removed first so that SaveAs never meets an existing file
                 ' at that path.
-                If IO.File.Exists(WorkFile()) Then Kill(WorkFile())
-                ' After SaveAs the open workbook refers to Work.xlsx, not the source. The workbook
+                If IO.File.Exists(WorkFile(sExt)) Then Kill(WorkFile(sExt))
+                ' After SaveAs the open workbook refers to the work file, not the source. The workbook
                 ' is closed and Excel quits before the files are touched on disk.
-                oExcelWB.SaveAs(WorkFile())
+                oExcelWB.SaveAs(WorkFile(sExt))
                 oExcelWB.Close()
                 oExcelApp.Quit()
                 oExcelWS = Nothing
@@ -161,9 +168,9 @@ Class clsMacro
                 oExcelApp = Nothing
                 ' File.Copy without the overwrite flag throws if the target exists, so the source
                 ' is deleted first. If the copy then fails, the source is already gone and only
-                ' Work.xlsx holds the result.
+                ' the work file holds the result.
                 If IO.File.Exists(SourceFile) Then Kill(SourceFile)
-                System.IO.File.Copy(WorkFile, SourceFile)
+                System.IO.File.Copy(WorkFile(sExt), SourceFile)
             End If
         End If
 
@@ -218,7 +225,7 @@ Class clsMacro
                         iSheet = CInt(ItemNode.InnerText)
                         ' CurrentSheet is a class field and persists across cell nodes. The sheet
                         ' is fetched again only when the number differs from the one last selected
-                        ' here.
+                        ' here, or when another kind of node came in between.
                         If iSheet <> CurrentSheet Then
                             CurrentSheet = iSheet
                             oExcelWS = oExcelWB.Worksheets(iSheet)
@@ -355,7 +362,7 @@ Class clsMacro
         If IsNumeric(ColorValue) Then Return CInt(ColorValue)
         ' Hex digits are taken as the raw number, so they are read in BGR order: "#0000FF" gives
         ' 255, which Excel shows as red, not blue.
-        If ColorValue.Substring(0, 1) = "#" Then Return Int64.Parse(ColorValue.Substring(1), System.Globalization.NumberStyles.HexNumber)
+        If ColorValue.StartsWith("#") Then Return Int64.Parse(ColorValue.Substring(1), System.Globalization.NumberStyles.HexNumber)
 
         ' ColorTranslator.ToOle produces the BGR value Excel expects, so named colours come out as
         ' their names say.
@@ -521,6 +528,14 @@ Class clsMacro
         End Select
     End Function
 
+    Private Sub CloseExcel()
+        If oExcelWB IsNot Nothing Then oExcelWB.Close(False)
+        If oExcelApp IsNot Nothing Then oExcelApp.Quit()
+        oExcelWS = Nothing
+        oExcelWB = Nothing
+        oExcelApp = Nothing
+    End Sub
+
     Public Sub LogEntry(ByVal LogFile As String, ByVal NewText As String)
         ' The file is created on first use and appended to afterwards. That is why LoadControlFile
         ' deletes the old log, so each run starts a fresh one. Timestamps use "dd-MMM-yyyy HH:mm",
@@ -545,8 +560,9 @@ Class clsMacro
         Return System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
     End Function
 
-    Public Function WorkFile() As String
-        Return PublicDataFolder() & "\ExcelMacro\Work.xlsx"
+    Public Function WorkFile(Optional ByVal sExt As String = "") As String
+        ' The work file takes the source's extension (.xlsx if it has none), so the workbook keeps its format.
+        Return PublicDataFolder() & "\ExcelMacro\Work" & If(sExt = "", ".xlsx", sExt)
     End Function
 
 End Class

@@ -55,8 +55,10 @@ Public Class frmExcelMacro
     End Sub
 
     Private Sub SaveFormSettings()
-        ' Must use the same key as LoadFormSettings, or the saved position is never read back.
-        oSystem.SetUserReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Top", Me.Top.ToString)
-        oSystem.SetUserReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Left", Me.Left.ToString)
+        ' Must use the same key as LoadFormSettings, or the saved position is never read back. A
+        ' minimized or maximized window keeps the position it is restored to.
+        Dim Place As Rectangle = If(Me.WindowState = FormWindowState.Normal, Me.Bounds, Me.RestoreBounds)
+        oSystem.SetUserReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Top", Place.Top.ToString)
+        oSystem.SetUserReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Left", Place.Left.ToString)
     End Sub
 End Class
