@@ -4,7 +4,7 @@ Imports CRUFLExport64
 Imports ExcelMacro
 Imports Xunit
 
-' clsMacro saves every workbook through one work file, and the window keeps its place in the registry.
+' clsMacro saves workbooks through shared work files, and the window keeps its place in the registry.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class ExcelMacroTests
