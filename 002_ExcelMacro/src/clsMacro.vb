@@ -161,11 +161,7 @@ Class clsMacro
                 ' After SaveAs the open workbook refers to the work file, not the source. The workbook
                 ' is closed and Excel quits before the files are touched on disk.
                 oExcelWB.SaveAs(WorkFile(sExt))
-                oExcelWB.Close()
-                oExcelApp.Quit()
-                oExcelWS = Nothing
-                oExcelWB = Nothing
-                oExcelApp = Nothing
+                Call CloseExcel()
                 ' File.Copy without the overwrite flag throws if the target exists, so the source
                 ' is deleted first. If the copy then fails, the source is already gone and only
                 ' the work file holds the result.
@@ -528,6 +524,9 @@ Class clsMacro
         End Select
     End Function
 
+    ''' <summary>
+    ''' Closes the workbook without saving it again, and quits Excel.
+    ''' </summary>
     Private Sub CloseExcel()
         If oExcelWB IsNot Nothing Then oExcelWB.Close(False)
         If oExcelApp IsNot Nothing Then oExcelApp.Quit()
