@@ -27,19 +27,16 @@ Public Class Tag
     Dim xDoc As System.Xml.XmlDocument
 
     Public Function Load(sFile As String, TagNames As String) As String Implements AlraTroInterfaces.iTag.Load
-        Dim sBuf() As String
-        Dim sReturn As String
         Dim xNodes As System.Xml.XmlNodeList
         Dim xN As System.Xml.XmlNode
         Dim iPos As Integer
 
         ' Clear creates xDoc, so it has to run before xDoc.Load below.
-        sReturn = Clear()
+        Call Clear()
         TagFile = sFile
         TagCount = 0
         If sFile = "" Then Return ""
         If Not IO.File.Exists(sFile) Then Return "UFL Error: Cannot find file=" & sFile
-        sBuf = IO.File.ReadAllLines(sFile)
         xDoc.Load(sFile)
         ' Only elements with exactly this name are collected. Each one's name and inner text fill
         ' one row.
