@@ -62,7 +62,7 @@ Public Class Grid
             End If
             If File.Exists(Filename) Then File.Delete(Filename)
             For r = 0 To GridRows
-                LineOut = (sGrid(r, 0))
+                LineOut = sGrid(r, 0)
                 If GridCols > 0 Then
                     For c = 1 To GridCols
                         ' Cells "a", "b" and "c" with separator "," give the line a,b,c.

@@ -25,7 +25,7 @@ Public Class xml
     Public Function XMLCreateHeader(RootName As String, ShortHeader As Boolean) As String Implements AlraTroInterfaces.iXML.XMLCreateHeader
         ' The declaration has no line break of its own. The AppendLine calls below add breaks
         ' after each later piece.
-        Dim xXML As StringBuilder = New StringBuilder("<?xml version=" & (Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "utf-8" & Chr(34) & "?>"))
+        Dim xXML As StringBuilder = New StringBuilder("<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "utf-8" & Chr(34) & "?>")
 
         Try
             If ShortHeader Then
