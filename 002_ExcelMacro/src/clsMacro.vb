@@ -14,7 +14,6 @@ Class clsMacro
     Public Function LoadControlFile(ByVal FileName As String) As String
         Dim sLog As String = ""
         Dim sResult As String = ""
-        Dim myFile As String = System.IO.Path.GetDirectoryName(FileName)
         Try
             ' The log sits beside the control file with the extension replaced; C:\jobs\a.xml logs
             ' to C:\jobs\a.log.
@@ -339,8 +338,7 @@ Class clsMacro
     Private Function CellRef(ByVal Row As Integer, ByVal Col As Integer) As String
         If Row = 0 Or Col = 0 Then Return ""
         If Col <= 26 Then
-            Dim s As String = Chr(Col + 64)
-            Return s & Row.ToString
+            Return Chr(Col + 64) & Row.ToString
         End If
 
         Dim col1, col2 As Integer

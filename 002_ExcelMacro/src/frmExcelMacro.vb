@@ -37,7 +37,6 @@ Public Class frmExcelMacro
 
     Private Sub LoadFormSettings()
         Dim s As String
-        Dim lLeft As Integer
 
         ' An empty value means no position was saved, so the designer location stays; a
         ' non-numeric value makes CInt throw.
@@ -48,8 +47,7 @@ Public Class frmExcelMacro
 
         s = oSystem.GetUserReg("Software\AlraTro\ExcelMaco\Forms\MainForm", "Left")
         If s <> "" Then
-            lLeft = CInt(s)
-            Me.Left = lLeft
+            Me.Left = CInt(s)
         End If
 
     End Sub
